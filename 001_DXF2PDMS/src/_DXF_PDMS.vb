@@ -134,6 +134,7 @@ Public Class _DXF_PDMS
             ' Any text that is not a number, including an emptied box, shows the message on each
             ' keystroke.
             num = Convert.ToDouble(txtScale.Text)
+            General.ScaleFactor = num
         Catch
             MessageBox.Show("Please enter scaling value (eg- 1000)")
         End Try

@@ -32,7 +32,10 @@ Public Class _Write_Mac
         Print("EndIf ")
         Print("!ZoneRef = !!ce")
     End Sub
-    Public Sub WriteTrans(ByVal Name As String)
+    ''' <summary>
+    ''' The name as WriteTrans stores it, so that NameExists compares like with like.
+    ''' </summary>
+    Function RemoveSpecialChars(ByVal Name As String) As String
 
         ' Names of 49 or 50 characters are kept whole; longer ones are cut to 48.
         If (Name.Length > 50) Then Name = Name.Substring(0, 48)
@@ -49,6 +52,10 @@ Public Class _Write_Mac
                 Name = Name.Replace(c, "_")
             End If
         Next i
+        Return Name
+    End Function
+    Public Sub WriteTrans(ByVal Name As String)
+        Name = RemoveSpecialChars(Name)
         NoOfNames += 1
         ' Index 0 stays empty; names live at 1..NoOfNames, which is the range NameExists scans.
         ReDim Preserve CreatedNames(NoOfNames)
@@ -669,10 +676,10 @@ Public Class _Write_Mac
         TransferedTypeName = ""
 
         InsertBlocks()
-        ' With no inserts written, one element named after the file is created. "C:\out\plant.mac"
-        ' gives "plant". Every ".mac" is removed, matching case.
+        ' With no inserts written, one element named after the file is created. "C:\out\plant.mac" or
+        ' "/out/plant.mac" gives "plant". Every ".mac" is removed, matching case.
         If TransferedTypeName = "" Then
-            Dim Name As String = MacFileName.Substring(MacFileName.LastIndexOf("\") + 1)
+            Dim Name As String = MacFileName.Substring(MacFileName.LastIndexOfAny("\/".ToCharArray()) + 1)
             Name = Name.Replace(".mac", "")
             WriteTrans(Name)
         End If
