@@ -25,5 +25,6 @@ Public Class AutoInstallTests
         Dim values As String = File.ReadAllText(Path.Combine(key, "values.xml"))
         Assert.Contains("name=""SSTLM""", values)
         Assert.Contains(">" & Dns.GetHostName() & "</value>", values)
+        Directory.Delete(folder, True)
     End Sub
 End Class

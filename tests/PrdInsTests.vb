@@ -4,10 +4,16 @@ Imports PrdIns
 ''' The setup menu's jobs, through the real form ProdName, its folder pointed at the test's own.
 ''' </summary>
 Public Class PrdInsTests
+    Implements IDisposable
+
     Private ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "prdins-" & Guid.NewGuid().ToString("N"))
 
     Public Sub New()
         Directory.CreateDirectory(Folder)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(Folder, True)
     End Sub
 
     Private Function Menu(Optional ByVal withIni As Boolean = True) As ProdName
