@@ -33,6 +33,19 @@ Public Class PrdInsTests
     End Sub
 
     <Fact>
+    Public Sub Start_WithASplash_ShowsItBehindTheProduct()
+        Using splash As New Drawing.Bitmap(40, 30)
+            splash.Save(Path.Combine(Folder, "splash.jpg"), Drawing.Imaging.ImageFormat.Jpeg)
+        End Using
+        Using boxes As New MessageBoxes, form As ProdName = Menu()
+            Assert.Empty(boxes.Shown)
+            Assert.Equal("3D DXF to PDMS/E3D", form.PrdName.Text)
+            Assert.Equal(" Version 1.0", form.PrVersion.Text)
+            Assert.Equal(New Drawing.Size(40, 30), form.BackgroundImage.Size)
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub Start_WithoutProductIni_ReportsIt()
         Using boxes As New MessageBoxes, form As ProdName = Menu(False)
             Assert.Single(boxes.Shown)

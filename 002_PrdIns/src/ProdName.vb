@@ -15,7 +15,7 @@ Public Class ProdName
         Dim Wds() As Char = "="
         Try
             If System.IO.File.Exists(app.ToString & "\splash.jpg") Then
-                Me.BackgroundImage = Bitmap.FromFile(app.ToString & "\splash.jpg")
+                Me.BackgroundImage = Bitmap.FromStream(System.IO.File.OpenRead(app.ToString & "\splash.jpg"))
             End If
             FileOpen(1, app.ToString & "\product.ini", OpenMode.Input)
             Do While Not EOF(1)                           ' Loop until end of file.
