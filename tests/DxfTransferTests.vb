@@ -80,14 +80,39 @@ Public Class DxfTransferTests
         Assert.Equal(first, Transfer(Path.Combine("data", "plant.dxf")))
     End Sub
 
-    <Fact>
-    Public Sub Header_InchUnitsSetTheFactorBeforeTheEntities()
-        Dim lines As String() = Transfer(Drawing("0 SECTION 2 HEADER 9 $ACADVER 1 AC1014 9 $LUNITS 70 1 0 ENDSEC " &
+    ''' <summary>
+    ''' $INSUNITS 1 is inches; $LUNITS 1 is only the scientific display format.
+    ''' </summary>
+    <Theory>
+    <InlineData("$INSUNITS", "IN", 25.4)>
+    <InlineData("$LUNITS", "", 1)>
+    Public Sub Header_InchUnitsSetTheFactorBeforeTheEntities(ByVal variable As String, ByVal units As String, ByVal factor As Double)
+        Dim lines As String() = Transfer(Drawing("0 SECTION 2 HEADER 9 $ACADVER 1 AC1014 9 " & variable & " 70 1 0 ENDSEC " &
                                                  "0 SECTION 2 ENTITIES 0 LINE 10 1 20 0 30 0 11 2 21 0 31 0 0 ENDSEC 0 EOF"))
         Assert.Equal("R14", DxfVersion)
-        Assert.Equal("IN", DxfUnits)
-        Assert.Equal(25.4, UnitsFactor)
-        Assert.Contains("new Point pos E 25.4 N 0 U 0 wrt /*", lines)
+        Assert.Equal(units, DxfUnits)
+        Assert.Equal(factor, UnitsFactor)
+        Assert.Contains("new Point pos E " & factor & " N 0 U 0 wrt /*", lines)
+    End Sub
+
+    <Fact>
+    Public Sub Numbers_AreWrittenWithAPoint_WhateverTheUsersCulture()
+        Dim culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Assert.Contains("new Point pos E 1.5 N 0 U 0 wrt /*", Transfer(Drawing("0 SECTION 2 ENTITIES 0 LINE 10 1.5 20 0 30 0 11 2 21 0 31 0 0 ENDSEC 0 EOF")))
+            Assert.Equal("de-DE", Threading.Thread.CurrentThread.CurrentCulture.Name)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = culture
+        End Try
+    End Sub
+
+    <Theory>
+    <InlineData("TOLERANCE")>
+    <InlineData("SPLINE")>
+    Public Sub AnEntityThatIsNotTransferred_EndsTheOneBefore(ByVal name As String)
+        Assert.Equal("New Pohe|obst 0|New pogo|new Point pos E 1 N 2 U 3 wrt /*|new Point pos E 4 N 5 U 6 wrt /*",
+                     Body("0 LINE 10 1 20 2 30 3 11 4 21 5 31 6 0 " & name & " 10 9 20 9 30 9 11 9 21 9 31 9"))
     End Sub
 
     <Fact>
@@ -96,6 +121,16 @@ Public Class DxfTransferTests
         Assert.Equal({"    Name /line"}, Named(lines))
         Assert.Equal("New Pohe|obst 0|New pogo|new Point pos E 1 N 2 U 3 wrt /*|new Point pos E 4 N 5 U 6 wrt /*",
                      String.Join("|", lines.SkipWhile(Function(l) l <> "New Pohe").Take(5)))
+    End Sub
+
+    <Fact>
+    Public Sub Insert_TurnsItsElementByItsAngle_AboutItsZ()
+        UnitsFactor = 25.4
+        Dim lines As String() = Transfer(Drawing("0 SECTION 2 BLOCKS 0 BLOCK 2 PUMP 70 0 10 0 20 0 30 0 0 ENDBLK 0 ENDSEC " &
+                                                 "0 SECTION 2 ENTITIES 0 INSERT 2 PUMP 10 1 20 0 30 0 50 90 0 ENDSEC 0 EOF"))
+        Assert.Equal("!EAy = !EAz.cross(!EAx)|!EAc = 0|!EAs = 1|!EAx.east = !EAx.east * !EAc + !EAy.east * !EAs|" &
+                     "!EAx.north = !EAx.north * !EAc + !EAy.north * !EAs|!EAx.up = !EAx.up * !EAc + !EAy.up * !EAs|ori X is $!EAx and Z is $!EAz",
+                     String.Join("|", lines.SkipWhile(Function(l) Not l.StartsWith("!EAy")).Take(7)))
     End Sub
 
     <Fact>
@@ -125,8 +160,24 @@ Public Class DxfTransferTests
     <Theory>
     <InlineData(0, "new Pohe|obst 0|new Pohe|obst 0|new pogo|new point pos E 0 N 0 U 0|new point pos E 0 N 0 U 0|new pogo|new point pos E 0 N 0 U 0|new point pos E 2 N 0 U 0")>
     <InlineData(1, "new Pohe|obst 0|new Pohe|obst 0|new pogo|new point pos E 0 N 0 U 0|new point pos E 0 N 0 U 0|new pogo|new point pos E 0 N 0 U 0|new point pos E 2 N 0 U 0|new pogo|new point pos E 2 N 0 U 0|new point pos E 0 N 0 U 0")>
+    <InlineData(128, "new Pohe|obst 0|new Pohe|obst 0|new pogo|new point pos E 0 N 0 U 0|new point pos E 0 N 0 U 0|new pogo|new point pos E 0 N 0 U 0|new point pos E 2 N 0 U 0")>
     Public Sub LwPolyline_OpenOrClosed(ByVal flag As Integer, ByVal written As String)
         Assert.Equal(written, Body("0 LWPOLYLINE 90 2 70 " & flag & " 10 0 20 0 10 2 20 0"))
+    End Sub
+
+    ''' <summary>
+    ''' Widths (40, 41) and bulges (42) between the vertices, and the extrusion after them, at top
+    ''' level and in a block; the LINE after them is still read.
+    ''' </summary>
+    <Fact>
+    Public Sub LwPolyline_WithWidthsAndBulges_KeepsItsVerticesAndExtrusion()
+        Const lw As String = "0 LWPOLYLINE 90 2 70 0 10 0 20 0 40 1 41 1 42 1 10 2 20 3 42 0 210 0 220 0 230 -1"
+        Dim lines As String() = Transfer(Drawing("0 SECTION 2 BLOCKS 0 BLOCK 2 B 70 0 10 0 20 0 30 0 " & lw & " 0 ENDBLK 0 ENDSEC " &
+                                                 "0 SECTION 2 ENTITIES 0 INSERT 2 B " & lw & " 0 LINE 10 0 20 0 30 0 11 1 21 0 31 0 0 ENDSEC 0 EOF"))
+        Assert.Equal(2, lines.Count(Function(l) l = "new point pos E 2 N 3 U 0"))
+        Assert.Equal(-1, read_dxf.block(1).lwpline(1).ori.z)
+        Assert.Equal(-1, read_dxf.lwpline(1).ori.z)
+        Assert.Equal(1, no_of_line)
     End Sub
 
     <Fact>
@@ -151,6 +202,15 @@ Public Class DxfTransferTests
         Using boxes As New MessageBoxes
             Assert.False(read_dxf.Read(Drawing("0 SECTION 2 ENTITIES 0 LWPOLYLINE 70 1 10 0 20 0 0 ENDSEC 0 EOF")))
             Assert.Equal({ProductDesc & ": 5 Invalid vertex count 0.."}, boxes.Shown)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MissingFile_IsReported_AndReadFails()
+        General.initialize()
+        Using boxes As New MessageBoxes
+            Assert.False(read_dxf.Read(Path.Combine("out", "missing.dxf")))
+            Assert.StartsWith(ProductDesc & ": 53 ", boxes.Shown.Single())
         End Using
     End Sub
 End Class

@@ -96,8 +96,8 @@ Public Class _DXF_PDMS
         If read_dxf.Read(_dxf_file_name.Text) = True Then
             write_mac.write(_mac_file_name.Text)
             MessageBox.Show("Transfer Successful")
-            Me.Cursor = Cursors.Default
         End If
+        Me.Cursor = Cursors.Default
 
     End Sub
 

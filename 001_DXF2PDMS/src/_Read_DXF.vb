@@ -130,11 +130,11 @@ Public Class _Read_DXF
         close_file()
         Return True
 L0:
-        ' Error 57 shows the message without calling close_file; every other error also closes the
-        ' file.
+        ' Every error shows its message and closes the file.
         Select Case Err.Number
             Case 57
                 MsgBox(Err.Number & " " & Err.Description & ".", vbCritical + vbOKOnly, ProductDesc)
+                close_file()
             Case Else
                 MsgBox(Err.Number & " " & Err.Description & ".", vbCritical + vbOKOnly, ProductDesc)
                 close_file()
@@ -143,9 +143,9 @@ L0:
     End Function
 
     Sub close_file()
-        ' file close
-        FileStreamReader.Close()
-        FileStream.Close()
+        ' file close; nothing is open yet when opening it failed
+        If FileStreamReader IsNot Nothing Then FileStreamReader.Close()
+        If FileStream IsNot Nothing Then FileStream.Close()
     End Sub
     Sub ReadDxf()
         InitEntityStr()
@@ -173,7 +173,7 @@ L0:
                 Codes = ReadCodes()
             End If
             If Codes(0) = "9" And Codes(1) = "$ACADVER" Then Assignversion()
-            If Codes(0) = "9" And Codes(1) = "$LUNITS" Then AssignUnits()
+            If Codes(0) = "9" And Codes(1) = "$INSUNITS" Then AssignUnits()
 
         Loop
         ' Header reading stops holding the pair that ended it, normally "0 ENDSEC". The flag hands
@@ -204,7 +204,7 @@ L0:
         End If
     End Sub
     Sub AssignUnits()
-        ' This consumes the value pair after $LUNITS, and it is used only if its group code is 70.
+        ' This consumes the value pair after $INSUNITS, and it is used only if its group code is 70.
         Codes = ReadCodes()
         If Codes(0) = "70" Then
             Select Case Codes(1)
@@ -401,9 +401,9 @@ L0:
                 If Codes(0) = "220" Then .ori.y = encode_double(Codes(1))
                 If Codes(0) = "230" Then .ori.z = encode_double(Codes(1))
                 ' Group 90 must come before the first 10; if the count is missing or zero,
-                ' CheckVertexCount throws. Vertices are expected as consecutive 10 and 20 pairs. A
-                ' pair with another code in that place is consumed and the coordinate stays 0. The
-                ' first 20 is taken without checking its group code.
+                ' CheckVertexCount throws. Each vertex is a 10 pair and its 20 pair; the widths
+                ' (40, 41) and bulge (42) that may follow a vertex are passed over. The first 20
+                ' is taken without checking its group code.
                 If Codes(0) = "10" Then
                     CheckVertexCount(.no_of_vertex)
                     ReDim .vertex(.no_of_vertex)
@@ -412,16 +412,19 @@ L0:
                     Codes = ReadCodes()
                     .vertex(1).y = encode_double(Codes(1))
                     For i = 2 To .no_of_vertex
-                        Codes = ReadCodes()
-                        If Codes(0) = "10" Then .vertex(i).x = encode_double(Codes(1))
+                        Do
+                            Codes = ReadCodes()
+                        Loop Until Codes(0) = "10"
+                        .vertex(i).x = encode_double(Codes(1))
                         Codes = ReadCodes()
                         If Codes(0) = "20" Then .vertex(i).y = encode_double(Codes(1))
                     Next i
+                End If
 
-                    ' The last pair read is a 20 pair, so this test is normally False. The caller
-                    ' then reads on and passes over any following pairs that do not start an
-                    ' entity.
-                    If EntityEnd() = True Then UsePreCodes = True
+                ' The extrusion pairs follow the vertices, so reading goes on until the next
+                ' entity.
+                If EntityEnd() = True Then
+                    UsePreCodes = True
                     Exit Sub
                 End If
             End With
@@ -465,7 +468,7 @@ L0:
                 If Codes(0) = "10" Then .point.x = encode_double(Codes(1))
                 If Codes(0) = "20" Then .point.y = encode_double(Codes(1))
                 If Codes(0) = "30" Then .point.z = encode_double(Codes(1))
-                If Codes(0) = "50" Then .ang = encode_double(Codes(1))
+                If Codes(0) = "50" Then .ang = EncodeDouble(Codes(1))
                 If Codes(0) = "210" Then .ori.x = encode_double(Codes(1))
                 If Codes(0) = "220" Then .ori.y = encode_double(Codes(1))
                 If Codes(0) = "230" Then .ori.z = encode_double(Codes(1))
@@ -714,15 +717,18 @@ L0:
                     Codes = ReadCodes()
                     .vertex(1).y = encode_double(Codes(1))
                     For i = 2 To .no_of_vertex
-                        Codes = ReadCodes()
-                        If Codes(0) = "10" Then .vertex(i).x = encode_double(Codes(1))
+                        Do
+                            Codes = ReadCodes()
+                        Loop Until Codes(0) = "10"
+                        .vertex(i).x = encode_double(Codes(1))
                         Codes = ReadCodes()
                         If Codes(0) = "20" Then .vertex(i).y = encode_double(Codes(1))
                     Next i
+                End If
 
-                    ' As at top level, the last pair read is normally a 20 pair, so the flag
-                    ' usually stays False here.
-                    If EntityEnd() = True Or BlockEnd() = True Then UsePreCodes = True
+                ' As at top level, reading goes on past the vertices to the extrusion pairs.
+                If EntityEnd() = True Or BlockEnd() = True Then
+                    UsePreCodes = True
                     Exit Sub
                 End If
             End With
@@ -774,9 +780,9 @@ L0:
         Return LineInput
     End Function
     Sub InitEntityStr()
-        ' There are 36 names at indices 0 to 35, and a new name needs the bound raised. Any listed
+        ' There are 37 names at indices 0 to 36, and a new name needs the bound raised. Any listed
         ' name ends the entity being read, so adding one changes where every Assign routine stops.
-        ReDim Entity(35)
+        ReDim Entity(36)
         Entity(0) = "LINE"
         Entity(1) = "CIRCLE"
         Entity(2) = "POLYLINE"
@@ -808,11 +814,12 @@ L0:
         Entity(28) = "SOLID"
         Entity(29) = "TABLE"
         Entity(30) = "TEXT"
-        Entity(31) = "TOLERENCE"
+        Entity(31) = "TOLERANCE"
         Entity(32) = "TRACE"
         Entity(33) = "VIEWPORT"
         Entity(34) = "WIPEOUT"
         Entity(35) = "XLINE"
+        Entity(36) = "SPLINE"
     End Sub
     ''' <summary>
     ''' A linear search over block(1) to block(no_of_blocks). The first block with a matching name

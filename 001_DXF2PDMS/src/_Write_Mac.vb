@@ -439,8 +439,9 @@ Public Class _Write_Mac
                 Case 1 'closed
                     LwPolyline(LwPline, True)
 
-                ' Flag 128 writes nothing.
+                ' Flag 128 alone is an open polyline; with 1 it is already written as closed.
                 Case 128
+                    If LwPline.PlineFalg = 128 Then LwPolyline(LwPline, False)
 
             End Select
         Next
@@ -556,13 +557,13 @@ Public Class _Write_Mac
 
     End Sub
     ''' <summary>
-    ''' A duplicate is renamed from the previous insert's name plus a shared counter. A second
-    ''' "PUMP" becomes "PUMP_1", and the next duplicate of any name gets "_2".
+    ''' A duplicate is renamed from its own name plus a shared counter. A second "PUMP" becomes
+    ''' "PUMP_1", and the next duplicate of any name gets "_2".
     ''' </summary>
     Function WriteTypeName(ByVal Name As String) As String
         Dim TypeName As String = RemoveSpecialChars(Name)
         If NameExists(TypeName) Then
-            TypeName = TransferedTypeName & "_" & TypeNameDupCount
+            TypeName = TypeName & "_" & TypeNameDupCount
             TypeNameDupCount += 1
         End If
         WriteTrans(TypeName)
@@ -589,6 +590,12 @@ Public Class _Write_Mac
             Print("!EAx = !zdir.cross(!EAz)")
         End If
         Print("!EAy = !EAz.cross(!EAx)")
+        ' The insert's angle, in degrees, turns X about Z towards Y.
+        Print("!EAc = " & Math.Round(Math.Cos(ang * Math.PI / 180), 9))
+        Print("!EAs = " & Math.Round(Math.Sin(ang * Math.PI / 180), 9))
+        Print("!EAx.east = !EAx.east * !EAc + !EAy.east * !EAs")
+        Print("!EAx.north = !EAx.north * !EAc + !EAy.north * !EAs")
+        Print("!EAx.up = !EAx.up * !EAc + !EAy.up * !EAs")
         Print("ori X is $!EAx and Z is $!EAz")
 
     End Sub
@@ -697,11 +704,18 @@ Public Class _Write_Mac
     ''' </summary>
     Sub write(ByRef MacFileName As String)
 
-        OpenFile(MacFileName)
-        WriteHeader()
-        WriteEntities(MacFileName)
-        WriteFooter()
-        CloseFile()
+        ' The macro's numbers take "." as decimal point whatever the user's culture.
+        Dim Culture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = Globalization.CultureInfo.InvariantCulture
+        Try
+            OpenFile(MacFileName)
+            WriteHeader()
+            WriteEntities(MacFileName)
+            WriteFooter()
+            CloseFile()
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = Culture
+        End Try
 
     End Sub
 
