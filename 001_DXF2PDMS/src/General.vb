@@ -65,7 +65,7 @@ Module General
     ''' The VERTEX flag bit that marks the vertices of a POLYLINE flag bit: curve-fit 2 - 1,
     ''' spline-fit 4 - 8, 3D polyline 8 - 32.
     ''' </summary>
-    Public Function PlineToVerMachBit(ByVal bit As Integer) As String
+    Public Function PlineToVerMatchBit(ByVal bit As Integer) As String
         Select Case bit
             Case 2
                 Return "1"

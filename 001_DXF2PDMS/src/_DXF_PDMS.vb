@@ -20,14 +20,14 @@ Public Class _DXF_PDMS
 
     Private Sub rbtnEquip_CheckedChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles rbtnEquip.CheckedChanged
         '   set the transfer type when the selection changes
-        SelectTranfer()
+        SelectTransfer()
     End Sub
 
     ''' <summary>
     ''' This runs when rbtnEquip is checked or unchecked, so picking Structure also lands here.
     ''' rbtnStruc has no handler of its own.
     ''' </summary>
-    Sub SelectTranfer()
+    Sub SelectTransfer()
         If rbtnEquip.Checked = True Then
             TransferType = "Equi"
         Else

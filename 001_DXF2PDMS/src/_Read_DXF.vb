@@ -42,7 +42,7 @@ Public Class _Read_DXF
     End Structure
 
     Public Structure _lwpline
-        Dim PlineFalg As Integer
+        Dim PlineFlag As Integer
         Dim PlineTypes() As String
         Dim vertex() As _xyz
         Dim ori As _xyz
@@ -54,7 +54,7 @@ Public Class _Read_DXF
     ''' declared by group 90.
     ''' </summary>
     Public Structure _pline
-        Dim PlineFalg As Integer
+        Dim PlineFlag As Integer
         Dim m_size As Integer
         Dim n_size As Integer
         Dim SurfMdens As Integer
@@ -82,7 +82,7 @@ Public Class _Read_DXF
     Public Structure _block
         Dim Name As String
         Dim Base_Point As _xyz
-        Dim BlockFalg As Integer
+        Dim BlockFlag As Integer
         Dim BlockTypes() As String
         Dim Line() As _line
         Dim circle() As _circle
@@ -302,7 +302,7 @@ L0:
         Do
             Codes = ReadCodes()
             With pline(no_of_plines)
-                If Codes(0) = "70" Then .PlineFalg = EncodeDouble(Codes(1)) : .PlineTypes = BitsDecode(.PlineFalg)
+                If Codes(0) = "70" Then .PlineFlag = EncodeDouble(Codes(1)) : .PlineTypes = BitsDecode(.PlineFlag)
                 If Codes(0) = "71" Then .m_size = EncodeDouble(Codes(1))
                 If Codes(0) = "72" Then .n_size = EncodeDouble(Codes(1))
                 If Codes(0) = "73" Then .SurfMdens = EncodeDouble(Codes(1))
@@ -395,7 +395,7 @@ L0:
         Do
             Codes = ReadCodes()
             With lwpline(no_of_lwplines)
-                If Codes(0) = "70" Then .PlineFalg = EncodeDouble(Codes(1)) : .PlineTypes = BitsDecode(.PlineFalg)
+                If Codes(0) = "70" Then .PlineFlag = EncodeDouble(Codes(1)) : .PlineTypes = BitsDecode(.PlineFlag)
                 If Codes(0) = "90" Then .no_of_vertex = EncodeDouble(Codes(1))
                 If Codes(0) = "210" Then .ori.x = encode_double(Codes(1))
                 If Codes(0) = "220" Then .ori.y = encode_double(Codes(1))
@@ -494,7 +494,7 @@ L0:
             End If
             With block(no_of_blocks)
                 If Codes(0) = "2" Then .Name = Codes(1)
-                If Codes(0) = "70" Then .BlockFalg = EncodeDouble(Codes(1)) : .BlockTypes = BitsDecode(.BlockFalg)
+                If Codes(0) = "70" Then .BlockFlag = EncodeDouble(Codes(1)) : .BlockTypes = BitsDecode(.BlockFlag)
                 If Codes(0) = "10" Then .Base_Point.x = encode_double(Codes(1))
                 If Codes(0) = "20" Then .Base_Point.y = encode_double(Codes(1))
                 If Codes(0) = "30" Then .Base_Point.z = encode_double(Codes(1))
@@ -609,7 +609,7 @@ L0:
         Do
             Codes = ReadCodes()
             With block(NoOfBlock).Pline(i)
-                If Codes(0) = "70" Then .PlineFalg = EncodeDouble(Codes(1)) : .PlineTypes = BitsDecode(.PlineFalg)
+                If Codes(0) = "70" Then .PlineFlag = EncodeDouble(Codes(1)) : .PlineTypes = BitsDecode(.PlineFlag)
                 If Codes(0) = "71" Then .m_size = EncodeDouble(Codes(1))
                 If Codes(0) = "72" Then .n_size = EncodeDouble(Codes(1))
                 If Codes(0) = "73" Then .SurfMdens = EncodeDouble(Codes(1))
@@ -699,7 +699,7 @@ L0:
         Do
             Codes = ReadCodes()
             With block(NoOfBlock).lwpline(Vi)
-                If Codes(0) = "70" Then .PlineFalg = EncodeDouble(Codes(1)) : .PlineTypes = BitsDecode(.PlineFalg)
+                If Codes(0) = "70" Then .PlineFlag = EncodeDouble(Codes(1)) : .PlineTypes = BitsDecode(.PlineFlag)
                 If Codes(0) = "90" Then .no_of_vertex = EncodeDouble(Codes(1))
                 If Codes(0) = "40" Then
                 End If

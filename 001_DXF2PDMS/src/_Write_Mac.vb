@@ -128,7 +128,7 @@ Public Class _Write_Mac
 
         Return False
     End Function
-    Public Sub WriteUints()
+    Public Sub WriteUnits()
         Print("var !PdmsPreUnits units")
         Print(DxfUnits & "  BORE")
         Print(DxfUnits & "  DISTANCE")
@@ -231,12 +231,12 @@ Public Class _Write_Mac
                 Case 1 'closed
                     PolygonBoxClosure = True
                 Case 2 'curve
-                    CurveFitVertices(Pline, PlineToVerMachBit(2))
+                    CurveFitVertices(Pline, PlineToVerMatchBit(2))
 
                 Case 4
-                    If SplineFitVertices(Pline, PlineToVerMachBit(4)) Then NonCurveVerticesWritten = True
+                    If SplineFitVertices(Pline, PlineToVerMatchBit(4)) Then NonCurveVerticesWritten = True
                 Case 8
-                    PolyLineVertices(Pline, PlineToVerMachBit(8), PolygonBoxClosure)
+                    PolyLineVertices(Pline, PlineToVerMatchBit(8), PolygonBoxClosure)
 
                 Case 16
                     If Not NonCurveVerticesWritten Then
@@ -441,7 +441,7 @@ Public Class _Write_Mac
 
                 ' Flag 128 alone is an open polyline; with 1 it is already written as closed.
                 Case 128
-                    If LwPline.PlineFalg = 128 Then LwPolyline(LwPline, False)
+                    If LwPline.PlineFlag = 128 Then LwPolyline(LwPline, False)
 
             End Select
         Next
