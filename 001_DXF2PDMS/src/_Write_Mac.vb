@@ -12,7 +12,7 @@ Public Class _Write_Mac
             File.Delete(fname)
         End If
         FileStream = New FileStream(fname, FileMode.CreateNew, FileAccess.Write, FileShare.Write)
-        FileStreamWriter = New StreamWriter(CType(FileStream, Stream))
+        FileStreamWriter = New StreamWriter(FileStream)
 
     End Sub
 
@@ -173,11 +173,10 @@ Public Class _Write_Mac
                 Print("new Pohe")
             End If
             If CreatePogo(Pline.vertex(i)) Then
-                Dim vertex As _Read_DXF._vertex = Pline.vertex(i)
                 PlotPoint(Pline.vertex, Pline.vertex(i).M1)
                 PlotPoint(Pline.vertex, Pline.vertex(i).M2)
                 PlotPoint(Pline.vertex, Pline.vertex(i).M3)
-                If vertex.M4 <> 0 Then PlotPoint(Pline.vertex, Pline.vertex(i).M4)
+                If Pline.vertex(i).M4 <> 0 Then PlotPoint(Pline.vertex, Pline.vertex(i).M4)
             End If
         Next
     End Sub

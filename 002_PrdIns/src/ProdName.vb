@@ -14,10 +14,10 @@ Public Class ProdName
         Dim words() As String
         Dim Wds() As Char = "="
         Try
-            If System.IO.File.Exists(app.ToString & "\splash.jpg") Then
-                Me.BackgroundImage = Bitmap.FromStream(System.IO.File.OpenRead(app.ToString & "\splash.jpg"))
+            If System.IO.File.Exists(app & "\splash.jpg") Then
+                Me.BackgroundImage = Bitmap.FromStream(System.IO.File.OpenRead(app & "\splash.jpg"))
             End If
-            FileOpen(1, app.ToString & "\product.ini", OpenMode.Input)
+            FileOpen(1, app & "\product.ini", OpenMode.Input)
             Do While Not EOF(1)                           ' Loop until end of file.
                 ReDim Preserve data(cntr)
                 data(cntr) = LineInput(1)                 ' Read line into variable.
@@ -45,19 +45,16 @@ Public Class ProdName
 
         ' StartupPath has no trailing backslash, so the ini value must start with one, e.g.
         ' "\Readme.pdf".
-        Dim RMe As String = app & ReadMe
-
         Try
-            System.Diagnostics.Process.Start(RMe)
+            System.Diagnostics.Process.Start(app & ReadMe)
         Catch exp As Exception
             MsgBox(exp.Message)
         End Try
     End Sub
 
     Private Sub ISSTLM_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ISSTLM.Click
-        Dim ISSTLM As String = app & "\SSTLM\Setup.exe"
         Try
-            System.Diagnostics.Process.Start(ISSTLM)
+            System.Diagnostics.Process.Start(app & "\SSTLM\Setup.exe")
         Catch exp As Exception
             MsgBox(exp.Message)
         End Try
@@ -66,9 +63,8 @@ Public Class ProdName
 
     Private Sub IClient_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles IClient.Click
 
-        Dim Client As String = app & "\Client\Setup.exe"
         Try
-            System.Diagnostics.Process.Start(Client)
+            System.Diagnostics.Process.Start(app & "\Client\Setup.exe")
         Catch exp As Exception
             MsgBox(exp.Message)
         End Try

@@ -13,7 +13,7 @@ Public Class Form1
 Protected Overrides Sub OnLoad(ByVal e As System.EventArgs)
     Me.Show()
     Dim t As New System.Timers.Timer(2000)
-    AddHandler t.Elapsed, New ElapsedEventHandler(AddressOf OnTime)
+    AddHandler t.Elapsed, AddressOf OnTime
     ' Fires once after two seconds so the form can paint first; Elapsed runs on a pool thread, not
     ' the UI thread.
     t.AutoReset = False
@@ -24,9 +24,9 @@ Try
 Dim Environmentkey As Microsoft.Win32.RegistryKey
 Environmentkey = Microsoft.Win32.Registry.LocalMachine.OpenSubKey("system\CurrentControlSet\control\Session Manager\Environment", True)
 Environmentkey.SetValue("SSTLM", System.Net.Dns.GetHostName)
-Dim IntRet As Integer = Shell("""" & Microsoft.VisualBasic.Compatibility.VB6.Support.GetPath & "\ConfigService.exe"" config sstlm type= interact type= own", AppWinStyle.Hide, True)
+Shell("""" & Microsoft.VisualBasic.Compatibility.VB6.Support.GetPath & "\ConfigService.exe"" config sstlm type= interact type= own", AppWinStyle.Hide, True)
 ' Shell waits for the config step to finish, so the service starts with its new settings.
-IntRet = Shell("cmd.exe /c net start sstlm", AppWinStyle.Hide, True)
+Shell("cmd.exe /c net start sstlm", AppWinStyle.Hide, True)
 End
 Catch exc As Exception
 MsgBox(exc.Message, MsgBoxStyle.Critical)
