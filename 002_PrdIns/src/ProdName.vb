@@ -12,7 +12,7 @@ Public Class ProdName
         Dim data() As String = New String() {""}
         Dim cntr As Integer
         Dim words() As String
-        Dim Wds() As Char = "="
+        Dim Separator() As Char = "="
         Try
             If System.IO.File.Exists(app & "\splash.jpg") Then
                 Me.BackgroundImage = Bitmap.FromStream(System.IO.File.OpenRead(app & "\splash.jpg"))
@@ -23,13 +23,13 @@ Public Class ProdName
                 data(cntr) = LineInput(1)                 ' Read line into variable.
                 cntr = cntr + 1
             Loop
-            words = data(7).Split(Wds)
+            words = data(7).Split(Separator)
             PrdName.Text = words(1).Trim
-            words = data(3).Split(Wds)
+            words = data(3).Split(Separator)
             PrVersion.Text = " Version " & Trim(words(1))
             IClient.Text = "2. Install " & PrdName.Text
 
-            words = data(8).Split(Wds)
+            words = data(8).Split(Separator)
             ReadMe = Trim(words(1))
 
             FileClose(1)
